@@ -46,16 +46,16 @@ Public Class ChrUsage
 
             ' The first half of the table is always page &HC. The screen's own page goes in the
             ' second half.
-            Dim bank1 As Integer = UpperChrBank * &H400 + Program.Rom.ChrOffset.Offset
+            Dim bank1 As Integer = UpperChrBank * &H400 + _Rom.ChrOffset.Offset
             ' Page 5 starts at &H1400 past ChrOffset.
-            Dim bank0 As Integer = lowerBank * &H400 + Program.Rom.ChrOffset.Offset
+            Dim bank0 As Integer = lowerBank * &H400 + _Rom.ChrOffset.Offset
 
             table.BeginWrite()
-            If bank1 + &H400 <= Program.Rom.data.Length Then
-                table.LoadTiles(Program.Rom, bank1, 0, 128)
+            If bank1 + &H400 <= _Rom.data.Length Then
+                table.LoadTiles(_Rom, bank1, 0, 128)
             End If
-            If bank0 + &H400 <= Program.Rom.data.Length Then
-                table.LoadTiles(Program.Rom, bank0, 128, 128)
+            If bank0 + &H400 <= _Rom.data.Length Then
+                table.LoadTiles(_Rom, bank0, 128, 128)
             End If
             table.EndWrite()
         End If

@@ -274,6 +274,8 @@ Public Class MapGenerator
         End Function
 
         Private Sub RenderScreen(ByRef outLocation As Point)
+            ' A cell past the area's last screen is left blank.
+            If _screenIndex >= Map.Area.Screens.Count Then Return
             outLocation = _Location
             ConstructNametable(outLocation)
 
@@ -293,7 +295,7 @@ Public Class MapGenerator
 
             'Set palette on the image
             Dim newImage As Bitmap = Map.Renderer.OutputBitmap
-            Dim pal As ScreenPalette = Map.Area.Screens(_screenIndex).GetBgPalette()
+            Dim pal As CompositePalette = Map.Area.Screens(_screenIndex).GetBgPalette()
             ' The palette is applied to the bitmap only after rendering.
             pal.ApplyToBitmap(newImage, 0)
         End Sub
@@ -322,6 +324,14 @@ Public Class MapGenerator
             End If
             Return Me
         End Function
+    End Class
+
+    Private Partial Class WholeMapTaskItem
+        Private Sub RenderCurrentScreen(ByRef outLocation As Point)
+            Dim location As New Point(_screenIndex Mod 16, _screenIndex \ 16)
+            Dim outScale As MapScale
+            Call New ScreenTaskItem(Map, _scale, _screenIndex, location).DoWork(outScale, outLocation)
+        End Sub
     End Class
 
 End Class

@@ -2,7 +2,7 @@ Imports Romulus.Nes
 
 ''' <summary>
 ''' Reads and writes one overworld screen directly in the ROM. Every offset comes from an expression
-''' under rom.screen in the spec, evaluated with this screen's numbers.
+''' in the screen's section of the spec, evaluated with this screen's numbers.
 ''' </summary>
 Public Class ScreenData
     Private _Format As RomSpecNode
@@ -388,22 +388,23 @@ Public Class ScreenData
     Private _pArmosReveal As pHRom
     Private _pArmosSecret As pHRom
 
-    Public Sub New(ByVal area As AreaData, ByVal index As Integer)
+    Public Sub New(ByVal area As AreaData, ByVal index As Integer, ByVal section As RomSpecNode)
         ' _area and _index must be set before InitParser, and InitParser must run before any
         ' offset expression, since expressions read screen, area, x and y.
         _area = area
         _index = index
 
-        _Format = Program.Rom.Spec.Node("rom").GetNode("screen")
+        _Format = section
 
         _Parser = New ExpressionParser
         InitParser()
 
-        ' Set only here; GetTsa and SetTsa require TsaArray, and SetTile throws for it.
-        _ScreenType = ScreenLayoutType.TsaArray
+        ' Taken from the area's layout format; GetTsa and SetTsa require TsaArray, and SetTile
+        ' requires TileArray.
+        _ScreenType = area.ScreenType
 
         _BankIndex = 0
-        ' Each key must exist under rom.screen, matched case-sensitively. A missing key throws
+        ' Each key must exist in the section, matched case-sensitively. A missing key throws
         ' RomSpecValueMissingException and the screen cannot be constructed.
         _pSecretReveal = ParseFormatOffsetExpression("secret_revel")
 

@@ -114,6 +114,14 @@ Public Class TilePicker
 
     End Sub
 
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseDown(e)
+
+        ' Inverse of the layout: a click at (40, 20) picks tile 2 + 1 * 16 = 18.
+        Me.SelectedTile = CByte(e.X \ tileSize + (e.Y \ tileSize) * tileSize)
+        RaiseEvent SelectionChanged(Me, EventArgs.Empty)
+    End Sub
+
     'Invalidate whenever the selection changes as a result of getting the focus.
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
         MyBase.OnGotFocus(e)

@@ -10,8 +10,8 @@ Public Class ZeldaRom
     Inherits Romulus.Nes.Rom(Of Mmc5)
 
 #Region " Fields "
-    Private _Format As Romulus.Nes.RomSpecNode
-    Private _AreaFormats As IList(Of Romulus.Nes.RomSpecNode)
+    Private _Format As RomSpecNode
+    Private _AreaFormats As IList(Of RomSpecNode)
     Private _ChrUsage As Infedit.ChrUsage
     Public Const OverworldBgPatternOffset As Integer = &H101010
     Public Const OverworldPaletteOffset As Integer = &H1C373
@@ -98,6 +98,18 @@ Public Class ZeldaRom
 #End Region
 
 #Region " Loading methods "
+    ''' <summary>
+    ''' Reads the areas that the Area groups of the format node describe, in their order.
+    ''' </summary>
+    Public Sub New(ByVal data As Byte(), ByVal format As RomSpecNode)
+        MyBase.New(data)
+        _Format = format
+        _AreaFormats = format.GetGroup("Area")
+        _ChrUsage = New ChrUsage(Me)
+        _OverworldSprPalette = New Romulus.Nes.CompositePalette(Me, OverworldPaletteOffset)
+        LoadAreas()
+    End Sub
+
     Private Sub LoadAreas()
         Dim areas As New List(Of AreaData)
         'Construct the Areas, one for each area.

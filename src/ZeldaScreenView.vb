@@ -27,7 +27,7 @@ Public Class ZeldaScreenView
 
     Public ReadOnly Property ScreenData As ScreenData
         Get
-            If ScreenData Is Nothing Then
+            If _ScreenData Is Nothing Then
                 If Host Is Nothing Then Return Nothing
                 If Host.AreaData Is Nothing Then Return Nothing
                 _ScreenData = Host.AreaData.Screens(ScreenID)

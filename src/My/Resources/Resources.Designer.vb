@@ -52,8 +52,13 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Ищет локализованную строку, похожую на 10 00 00 00 00 00 00 00 00 00 00 00 00 00 00 00 00 00
-        '''00 00 00 00 00 00 00 00.
+        '''  Ищет локализованную строку, похожую на // Where Infedit finds each area of the ROM. Offsets are file offsets, the 16-byte header
+        '''// included; $ marks hex. A section&apos;s expressions may use screen, area, group (screen \ 64),
+        '''// half (screen \ 128), x (screen Mod 16) and y (screen \ 16).
+        '''Rom:
+        '''    Area:
+        '''        Name = Overworld 1
+        '''[остаток строки усечен]&quot;;.
         '''</summary>
         Friend ReadOnly Property DefaultRomFormat() As String
             Get

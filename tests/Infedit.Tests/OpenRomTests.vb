@@ -1,0 +1,20 @@
+Public Class OpenRomTests
+    <Fact>
+    Public Sub AreasComeFromTheFormat()
+        Dim rom As ZeldaRom = Sample.OpenRom()
+        Assert.Equal(4, rom.Areas.Count)
+        Assert.Equal("Overworld 1", rom.Areas(0).Name)
+        Assert.Equal(ScreenLayoutType.TsaArray, rom.Areas(0).ScreenType)
+        Assert.Equal(ScreenLayoutType.TileArray, rom.Areas(1).ScreenType)
+        Assert.Equal(128, rom.Areas(2).Screens.Count)
+        Assert.True(rom.Areas(3).IsCaveArea)
+        Assert.Equal(16, rom.Areas(3).Screens.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WorldViewLoadsOneViewPerScreen()
+        Dim rom As ZeldaRom = Sample.OpenRom()
+        Dim world As ZeldaWorldView = Sample.OpenWorld(rom, 3)
+        Assert.Equal(16, world.Screens.AllLoadedViews.Count())
+    End Sub
+End Class

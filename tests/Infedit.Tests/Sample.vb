@@ -1,0 +1,24 @@
+Imports Romulus.Nes
+
+''' <summary>
+''' Builds what the program builds when it opens a ROM: a ZeldaRom from the sample ROM's bytes and
+''' the built-in format's Rom node.
+''' </summary>
+Friend Module Sample
+    Private ReadOnly Image As Byte() = SampleRom.SampleRomWriter.Create()
+
+    Public Function OpenRom() As ZeldaRom
+        Return New ZeldaRom(CType(Image.Clone(), Byte()), Program.RomFormat.GetNode("Rom"))
+    End Function
+
+    ''' <summary>A world view as Form1 sets it up after opening a ROM, showing one area.</summary>
+    Public Function OpenWorld(ByVal rom As ZeldaRom, ByVal area As Integer) As ZeldaWorldView
+        Dim world As New ZeldaWorldView()
+        world.Size = New Size(600, 400)
+        world.AreaData = rom.Areas(area)
+        world.Rom = rom
+        world.ReevaluateEmptyScreens()
+        world.RedrawAll()
+        Return world
+    End Function
+End Module
