@@ -22,3 +22,17 @@ Friend Module Sample
         Return world
     End Function
 End Module
+
+''' <summary>Calls a member that the program keeps Protected or Private, as its own callers do.</summary>
+Friend Module Members
+    Public Function CallMember(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Dim type As Type = target.GetType()
+        While type IsNot Nothing
+            For Each method As Reflection.MethodInfo In type.GetMethods(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly)
+                If method.Name = name AndAlso method.GetParameters().Length = args.Length Then Return method.Invoke(target, args)
+            Next
+            type = type.BaseType
+        End While
+        Throw New MissingMethodException(target.GetType().Name, name)
+    End Function
+End Module
