@@ -47,7 +47,7 @@ Namespace Nes
 
     ''' <summary>The bytes of an iNES file.</summary>
     Public Class Rom
-        Public Const HeaderSize As Integer = 16
+        Friend Const HeaderSize As Integer = 16
         Private ReadOnly _Data As Byte()
 
         Public Sub New(ByVal data As Byte())
@@ -128,17 +128,8 @@ Namespace Nes
 
     ''' <summary>One bank mapping: converts between file offsets and CPU addresses.</summary>
     Public MustInherit Class Mapper
-        Private ReadOnly _Rom As Rom
-
         Public Sub New(ByVal rom As Rom)
-            _Rom = rom
         End Sub
-
-        Public ReadOnly Property Rom() As Rom
-            Get
-                Return _Rom
-            End Get
-        End Property
 
         Protected MustOverride Function getAddress(ByVal unheaderedOffset As Integer) As pCpu
         Protected MustOverride Function resolveAddress(ByVal pointer As pCpu) As Integer
