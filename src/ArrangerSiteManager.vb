@@ -28,6 +28,7 @@ Public Class ArrangerManager
 
         While Not Filestream Is Nothing
             AddArranger(Filestream)
+            Filestream.Dispose()
             i += 1
             Filestream = GetArrangerFileForReading(i)
         End While
@@ -50,6 +51,7 @@ Public Class ArrangerManager
                 bErros = True
             Else
                 Call Arrangers(i).ExportLayout(Filestream)
+                Filestream.Dispose()
             End If
         Next
 
