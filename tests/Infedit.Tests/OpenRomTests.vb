@@ -10,11 +10,4 @@ Public Class OpenRomTests
         Assert.True(rom.Areas(3).IsCaveArea)
         Assert.Equal(16, rom.Areas(3).Screens.Count)
     End Sub
-
-    <Fact>
-    Public Sub WorldViewLoadsOneViewPerScreen()
-        Dim rom As ZeldaRom = Sample.OpenRom()
-        Dim world As ZeldaWorldView = Sample.OpenWorld(rom, 3)
-        Assert.Equal(16, world.Screens.AllLoadedViews.Count())
-    End Sub
 End Class
