@@ -57,7 +57,7 @@ Public Class ViewTests
         Next
     End Sub
 
-    Private Shared Function Paint(ByVal world As ZeldaWorldView, ByVal view As ZeldaScreenView) As Bitmap
+    Private Shared Function Paint(ByVal view As ZeldaScreenView) As Bitmap
         Dim image As New Bitmap(1100, 400, PixelFormat.Format32bppArgb)
         Using g As Graphics = Graphics.FromImage(image)
             Dim bounds As Rectangle = view.ScreenBounds
@@ -291,7 +291,7 @@ Public Class ViewTests
         Dim world As ZeldaWorldView = Sample.OpenWorld(rom, 0)
         Dim sv As ZeldaScreenView = View(world, 1)
         ' Screen 1 (cell 1,0): boulder at pixel (48,32), grave (96,64), armos (160,112).
-        Dim colourAt = Function(x As Integer, y As Integer) Paint(world, sv).GetPixel(256 + x + 5, y + 5).ToArgb()
+        Dim colourAt = Function(x As Integer, y As Integer) Paint(sv).GetPixel(256 + x + 5, y + 5).ToArgb()
         Dim orange As Integer = Color.Orange.ToArgb()
         Dim green As Integer = Color.Green.ToArgb()
         Dim pink As Integer = Color.HotPink.ToArgb()
