@@ -106,7 +106,7 @@ Partial Class Form1
         'tsaPicker
         '
         Me.tsaPicker.Enabled = False
-        Me.tsaPicker.Location = New System.Drawing.Point(16, 33)
+        Me.tsaPicker.Location = New System.Drawing.Point(16, 6)
         Me.tsaPicker.Name = "tsaPicker"
         Me.tsaPicker.Patterns = Nothing
         Me.tsaPicker.Rom = Nothing

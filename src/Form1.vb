@@ -184,6 +184,7 @@ Public Class Form1
             lblScreen.Text = "Nothing configurable selected"
         Else
             PropertyGrid1.SelectedObject = ScreenDataEditor
+            PropertyGrid1.Refresh()
             ' Screen index as two hex digits, e.g. 10 shows "Screen 0A".
             lblScreen.Text = "Screen " & worldEditor.SelectedScreen.ScreenData.Index.ToString("X2")
         End If
@@ -368,10 +369,10 @@ Public Class Form1
             Dim sdata As ScreenData = worldEditor.SelectedScreen.ScreenData
             tsaPicker.Palette = sdata.GetBgPalette
             TilePicker1.SetPatternTable(sdata.GetDisplayPatterns, sdata.GetBgPalette.GetPalette(GrabbedPalette))
-            Arrangers.SetPatterns(sdata.GetPatterns, sdata.GetBgPalette)
+            UpdateArrangerPatterns()
 
             PaletteControl1.PaletteData = sdata.GetBgPalette
-            tsaPicker.Patterns = sdata.GetPatterns
+            tsaPicker.Patterns = If(_UseCustomCHR, worldEditor.GetCustomChr, sdata.GetPatterns)
         End If
         ' Runs last so that in custom CHR mode the tile picker shows the custom banks rather than
         ' the screen patterns set above.
@@ -463,6 +464,7 @@ Public Class Form1
         CaveEditor.Area = worldEditor.AreaData
         worldEditor.ClearFocus()
         PropertyGrid1.SelectedObject = CaveEditor
+        PropertyGrid1.Refresh()
         cboCaves.Visible = True
         cboCaves.SelectedIndex = 0
     End Sub
@@ -504,6 +506,7 @@ Public Class Form1
     Private Sub cboCaves_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboCaves.SelectedIndexChanged
         CaveEditor.CaveIndex = cboCaves.SelectedIndex
         PropertyGrid1.SelectedObject = CaveEditor
+        PropertyGrid1.Refresh()
     End Sub
 
     Private Sub mnuBoulderGraveSecrets_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBoulderGraveSecrets.Click

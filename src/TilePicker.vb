@@ -32,8 +32,9 @@ Public Class TilePicker
         gPatterns = Graphics.FromImage(patterns)
 
         ' Selectable lets the picker take focus. Opaque skips erasing the background, since
-        ' OnPaint covers the 256x256 area.
-        MyBase.SetStyle(ControlStyles.Selectable Or ControlStyles.Opaque, True)
+        ' OnPaint covers the 256x256 area, whose size FixedWidth and FixedHeight keep when the form
+        ' scales.
+        MyBase.SetStyle(ControlStyles.Selectable Or ControlStyles.Opaque Or ControlStyles.FixedWidth Or ControlStyles.FixedHeight, True)
     End Sub
 
     ''' <summary>

@@ -30,7 +30,8 @@ Public Class TsaSelector
 
     Public Sub New()
         ' Opaque means the control paints its whole area itself, so no background is erased first.
-        Me.SetStyle(ControlStyles.Opaque, True)
+        ' FixedWidth and FixedHeight keep the 256x256 grid's size when the form scales.
+        Me.SetStyle(ControlStyles.Opaque Or ControlStyles.FixedWidth Or ControlStyles.FixedHeight, True)
     End Sub
 
     Protected Overrides Sub BeforeRender()

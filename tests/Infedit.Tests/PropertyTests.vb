@@ -6,6 +6,25 @@ Public Class PropertyTests
     ' Per-screen table offset for area 1 (tables are base + area * $4000 + screen).
     Private Const A1 As Integer = &H4000
 
+    ''' <summary>Selects the grid's row of that label; categories hold the rows.</summary>
+    Private Shared Sub SelectRow(ByVal grid As PropertyGrid, ByVal label As String)
+        Dim root As GridItem = grid.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        root.GridItems.Cast(Of GridItem)().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)()).Single(Function(r) r.Label = label).Select()
+    End Sub
+
+    ''' <summary>The grid's value box must show the selected row's value as it is now.</summary>
+    Private Shared Sub AssertGridShowsCurrentValue(ByVal grid As PropertyGrid)
+        Dim row As GridItem = grid.SelectedGridItem
+        Dim box As Control = grid
+        While Not TypeOf box Is TextBox
+            box = box.Controls.Cast(Of Control)().First(Function(c) TypeOf c Is TextBox OrElse c.Controls.Count > 0)
+        End While
+        Assert.Equal(row.PropertyDescriptor.Converter.ConvertToString(row.Value), box.Text)
+    End Sub
+
     <Fact>
     Public Sub ScreenPositionsAreTilesBelowTheStatusBarAndRedraw()
         Dim rom As ZeldaRom = Sample.OpenRom()
@@ -37,6 +56,14 @@ Public Class PropertyTests
         Assert.Equal(&HFE, rom.data(&H1CB90 + s))
         ' The next screen's bytes are its own: boulder X ((27 + 2) Mod 16) * 16.
         Assert.Equal(208, rom.data(&H1C890 + s + 1))
+
+        ' On Form1 the grid shows the newly selected screen's values, not the last screen's.
+        Using form As Form1 = Sample.OpenForm(Sample.OpenRom(), 0)
+            SelectRow(form.PropertyGrid1, "Boulder Stairway X")
+            form.worldEditor.SetFocus(View(form.worldEditor, 2))
+            Assert.Equal("Screen 02", form.lblScreen.Text)
+            AssertGridShowsCurrentValue(form.PropertyGrid1)
+        End Using
     End Sub
 
     <Fact>
@@ -140,6 +167,14 @@ Public Class PropertyTests
         Assert.Equal(CaveDataProxy.CaveStrings.str10, other.CaveString)
         ' Area 0's own cave 3 items are untouched: (9 + j) And &H3F Or ((3 + j) Mod 4) << 6.
         Assert.Equal(&HC9, rom.data(&H1C010 + &H410 + 9))
+
+        ' On Form1 the grid shows the chosen cave's values, not cave 0's.
+        Using form As Form1 = Sample.OpenForm(Sample.OpenRom(), 0)
+            form.mnuEditCaves.PerformClick()
+            SelectRow(form.PropertyGrid1, "Item 1")
+            form.cboCaves.SelectedIndex = 5
+            AssertGridShowsCurrentValue(form.PropertyGrid1)
+        End Using
     End Sub
 
     <Fact>

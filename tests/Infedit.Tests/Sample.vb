@@ -21,6 +21,26 @@ Friend Module Sample
         world.RedrawAll()
         Return world
     End Function
+
+    ''' <summary>
+    ''' Form1 as its Open button leaves it (the file dialog left out), then showing one area as
+    ''' chosen in cboArea.
+    ''' </summary>
+    Public Function OpenForm(ByVal rom As ZeldaRom, ByVal area As Integer) As Form1
+        Dim form As New Form1()
+        GetType(Form1).GetField("_Rom", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, rom)
+        CallMember(form, "InitAreaList")
+        form.tsaPicker.Rom = rom
+        form.worldEditor.TsaSelector = form.tsaPicker
+        form.worldEditor.Rom = rom
+        form.cboArea.SelectedIndex = area
+        form.worldEditor.SelectAnyScreen()
+        Return form
+    End Function
+
+    Public Function View(ByVal world As ZeldaWorldView, ByVal screen As Integer) As ZeldaScreenView
+        Return world.Screens.AllLoadedViews.Cast(Of ZeldaScreenView)().Single(Function(v) v.ScreenID = screen)
+    End Function
 End Module
 
 ''' <summary>Calls a member that the program keeps Protected or Private, as its own callers do.</summary>

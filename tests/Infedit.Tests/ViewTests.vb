@@ -16,10 +16,6 @@ Public Class ViewTests
         Return ((x Mod 2) + (y Mod 2) * 2) * 2
     End Function
 
-    Private Shared Function View(ByVal world As ZeldaWorldView, ByVal screen As Integer) As ZeldaScreenView
-        Return world.Screens.AllLoadedViews.Cast(Of ZeldaScreenView)().Single(Function(v) v.ScreenID = screen)
-    End Function
-
     ''' <summary>Press, move and release in control coordinates (cells 256x176).</summary>
     Private Shared Sub Drag(ByVal world As ZeldaWorldView, ByVal button As MouseButtons, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
         CallMember(world, "OnMouseDown", New MouseEventArgs(button, 1, x1, y1, 0))
@@ -243,6 +239,21 @@ Public Class ViewTests
         Dim section As Bitmap = world.GetScreenPatterns(View(world, 70))
         AssertTile(rom, section, 1, chr + 16 * 1024 + 16)
         AssertTile(rom, section, 130, chr + 18 * 1024 + 2 * 16)
+
+        ' On Form1 the block picker and the arrangers keep the custom banks on another screen and
+        ' in another area, until Auto.
+        Using form As Form1 = Sample.OpenForm(Sample.OpenRom(), 0)
+            Dim arranger As TileArranger = CType(CallMember(form, "get_Arrangers"), ArrangerManager).AddNewArranger()
+            Dim arrangerPatterns = Function() GetType(TileArranger).GetField("patterns", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(arranger)
+            form.nudChrA.Value = 3
+            For Each change As Action In {Sub() form.worldEditor.SetFocus(View(form.worldEditor, 5)), Sub() form.cboArea.SelectedIndex = 1}
+                change()
+                Assert.Same(form.worldEditor.GetCustomChr, form.tsaPicker.Patterns)
+                Assert.Same(form.worldEditor.GetCustomChr, arrangerPatterns())
+            Next
+            CallMember(form, "btnAutoCHR_Click", form.btnAutoCHR, EventArgs.Empty)
+            Assert.Same(form.worldEditor.SelectedScreen.ScreenData.GetPatterns, form.tsaPicker.Patterns)
+        End Using
     End Sub
 
     <Fact>
@@ -266,6 +277,19 @@ Public Class ViewTests
         picker.TsaDisplayMode = TsaSelector.TsaDisplay.Fourth
         Assert.Equal({36, 36, own(4)}, {shown(2), shown(3), shown(4)})
         Assert.DoesNotContain(36, {own(1), own(2), own(3), own(4)})
+
+        ' On Form1, scaled to its font, both pickers keep their 256x256 grid and nothing covers the
+        ' Normal / Halves / All choices of a block area.
+        Using form As Form1 = Sample.OpenForm(Sample.OpenRom(), 0)
+            Assert.Equal(New Size(256, 256), form.tsaPicker.Size)
+            Assert.Equal(New Size(256, 256), form.TilePicker1.Size)
+            form.Show()
+            For Each radio As RadioButton In {form.radTsaNormal, form.radTsaHalf, form.radTsaAll}
+                For Each spot As Point In {radio.Location + New Size(1, 1), radio.Location + New Size(radio.Width \ 2, radio.Height \ 2)}
+                    Assert.Same(radio, form.Panel1.GetChildAtPoint(spot, GetChildAtPointSkip.Invisible))
+                Next
+            Next
+        End Using
     End Sub
 
     <Fact>
