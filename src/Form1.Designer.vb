@@ -512,8 +512,8 @@ Partial Class Form1
         Me.ClientSize = New System.Drawing.Size(710, 696)
         Me.Controls.Add(Me.PaletteControl1)
         Me.Controls.Add(Me.btnAutoCHR)
-        Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.worldEditor)
+        Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.ToolStrip1)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "Form1"

@@ -279,11 +279,12 @@ Public Class ViewTests
         Assert.DoesNotContain(36, {own(1), own(2), own(3), own(4)})
 
         ' On Form1, scaled to its font, both pickers keep their 256x256 grid and nothing covers the
-        ' Normal / Halves / All choices of a block area.
+        ' Normal / Halves / All choices of a block area, nor the world view's first screen column.
         Using form As Form1 = Sample.OpenForm(Sample.OpenRom(), 0)
             Assert.Equal(New Size(256, 256), form.tsaPicker.Size)
             Assert.Equal(New Size(256, 256), form.TilePicker1.Size)
             form.Show()
+            Assert.InRange(form.worldEditor.Left, form.Panel1.Right, form.ClientSize.Width)
             For Each radio As RadioButton In {form.radTsaNormal, form.radTsaHalf, form.radTsaAll}
                 For Each spot As Point In {radio.Location + New Size(1, 1), radio.Location + New Size(radio.Width \ 2, radio.Height \ 2)}
                     Assert.Same(radio, form.Panel1.GetChildAtPoint(spot, GetChildAtPointSkip.Invisible))
