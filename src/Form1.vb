@@ -372,7 +372,7 @@ Public Class Form1
             UpdateArrangerPatterns()
 
             PaletteControl1.PaletteData = sdata.GetBgPalette
-            tsaPicker.Patterns = If(_UseCustomCHR, worldEditor.GetCustomChr, sdata.GetPatterns)
+            tsaPicker.Patterns = GetActivePatterns()
         End If
         ' Runs last so that in custom CHR mode the tile picker shows the custom banks rather than
         ' the screen patterns set above.
