@@ -102,6 +102,13 @@ Partial Public Class AreaData
                 Throw New RomSpecException("Invalid area type: " & discriminator.Value)
             End If
         End If
+        ' A cave area takes the cave layout and attribute bank pairs instead.
+        If _areaType = AreaType.Cave Then
+            _LayoutBank1 = Rom.Mappers.Get16KBank(FirstCaveLayoutBank)
+            _LayoutBank2 = Rom.Mappers.Get16KBank(FirstCaveLayoutBank + 1)
+            _AttributeBank1 = Rom.Mappers.Get16KBank(FirstCaveAttributeBank)
+            _AttributeBank2 = Rom.Mappers.Get16KBank(FirstCaveAttributeBank + 1)
+        End If
 
         ' Load screen data
         Dim screens As New List(Of ScreenData)

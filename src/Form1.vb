@@ -75,7 +75,7 @@ Public Class Form1
 
     Public Sub UpdateText()
         Dim ver As Version = Assembly.GetExecutingAssembly.GetName.Version
-        Me.Text = "Infedit {version}".Replace("{version}", ver.Major.ToString & "." & ver.Minor.ToString & "." & ver.MajorRevision.ToString)
+        Me.Text = "Infedit {version}".Replace("{version}", ver.Major.ToString & "." & ver.Minor.ToString & "." & ver.Build.ToString)
         ' RomOpener.FileName is also the path btnSave writes to.
         If Me.Rom IsNot Nothing Then Me.Text &= " - " & System.IO.Path.GetFileName(RomOpener.FileName)
     End Sub

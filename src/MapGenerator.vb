@@ -111,11 +111,12 @@ Public Class MapGenerator
             ProcessOneItem()
             Application.DoEvents()
         Loop
+        UnregisterIdleHandler()
     End Sub
 
     Public Sub ProcessOneItem()
         'Get an item to work on
-        If ProcessingItem Is Nothing Then
+        If ProcessingItem Is Nothing AndAlso TaskList.Count > 0 Then
             ' Takes the oldest queued item.
             ProcessingItem = TaskList(0)
             TaskList.RemoveAt(0)

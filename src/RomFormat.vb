@@ -80,7 +80,7 @@ Friend Class XmlHelper
         Try
             For i As Integer = 0 To node.ChildNodes.Count - 1
                 If node.ChildNodes(i).Name = name Then
-                    Return ParseInt(node.ChildNodes(i).Value)
+                    Return ParseInt(node.ChildNodes(i).InnerText)
                 End If
             Next
             For i As Integer = 0 To node.Attributes.Count - 1

@@ -48,6 +48,8 @@ Public Class RomSpec
                 n = l.Substring(0, ei).Trim
                 v = l.Substring(ei + 1).Trim
                 AddValue(n, v)
+            ElseIf ci < 0 Then
+                Throw New RomSpecException("Name missing before equals sign (" & l & ").")
             Else
                 Dim n, after As String
                 n = l.Substring(0, ci).Trim

@@ -81,16 +81,16 @@ Public Class ScreenData
             tsaxl = x And 1
             tsayl = y And 1
             Dim tsao As Integer
-            tsao = Rom(_pLayout + y + x * 11)
+            tsao = Rom(_pLayout + tsay + tsax * 11)
             Dim t As TSA
             t = Program.TSAs.GetTsa(tsao)
-            ' Parity picks the quarter: even x and y give tile1, odd x tile2, odd y tile3, both
-            ' odd tile4. For example, (3, 4) gives tile2. Any other layout type falls through and
+            ' Parity picks the quarter: even x and y give tile1, odd y tile2, odd x tile3, both
+            ' odd tile4. For example, (3, 4) gives tile3. Any other layout type falls through and
             ' returns 0.
             Select Case tsaxl + 2 * tsayl
                 Case 0 : Return t.tile1
-                Case 1 : Return t.tile2
-                Case 2 : Return t.tile3
+                Case 1 : Return t.tile3
+                Case 2 : Return t.tile2
                 Case 3 : Return t.tile4
             End Select
         End If
@@ -220,7 +220,7 @@ Public Class ScreenData
         xy = (x Mod 2) + (y Mod 2) * 2
         Dim nop As Integer
         nop = xy * 2
-        Rom(_pAttributes + y + x * 12) = CType((pal And 3) << (nop), Byte)
+        Rom(_pAttributes + y + x * 12) = CType(Rom(_pAttributes + y + x * 12) And Not (3 << nop) Or (pal And 3) << (nop), Byte)
     End Sub
 
 

@@ -78,7 +78,7 @@ Public Class ZeldaRom
 
     Public ReadOnly Property OverworldDisplayPatterns() As System.Drawing.Bitmap
         Get
-            Return Me._OverworldPatterns.PatternImage
+            Return Me._OverworldDisplayPatterns.PatternImage
         End Get
     End Property
 

@@ -117,6 +117,7 @@ Public Class RuleTests
         Assert.Equal("Sword of none", c.ConvertFrom("Sword of none"))
         Assert.Equal("White Sword", c.ConvertTo(ItemNames.White_Sword, GetType(String)))
         Assert.Equal("White Sword", c.ConvertTo("White_Sword", GetType(String)))
+        Assert.Equal("Sword of none", c.ConvertTo("Sword of none", GetType(String)))
         Assert.Equal("9", c.ConvertTo(CType(9, ItemNames), GetType(String)))
     End Sub
 
@@ -129,5 +130,14 @@ Public Class RuleTests
         Assert.Equal("1A - Container Heart", c.ConvertTo(ItemType.ContainerHeart, GetType(String)))
         Assert.Equal("1A - Container Heart", c.ConvertTo("ContainerHeart", GetType(String)))
         Assert.Equal(GetType(YupNopeOptions).ToString(), EnumDescConverter.GetEnumDescription(GetType(YupNopeOptions), "Maybe"))
+    End Sub
+
+    <Fact>
+    Public Sub RomFormatValuesAreReadFromAttributesOrChildElements()
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml("<CaveData oDweller=""$6E7F""><oTextPtr>&amp;H45B2</oTextPtr></CaveData>")
+        Dim format As New CaveDataFormat(doc.DocumentElement)
+        Assert.Equal(&H6E7F, format.oDwellerList)
+        Assert.Equal(&H45B2, format.oTextPtr)
     End Sub
 End Class

@@ -79,6 +79,8 @@ Public Class ViewTests
         ' Screen 17 (cell 1,1) shows its block (0,0): byte (7*17) And &HFF.
         Dim block As TSA = Program.TSAs.GetTsa(rom(Layout(0, 17)))
         Assert.Equal(CInt(block.tile1), View(world, 17).NameTable(0, 0).Tile)
+        ' Tile (3,2) is the right-hand top tile of block (1,1).
+        Assert.Equal(View(world, 17).NameTable(3, 2).Tile, CInt(rom.Areas(0).Screens(17).GetTile(3, 2)))
     End Sub
 
     <Fact>
@@ -100,10 +102,12 @@ Public Class ViewTests
         Assert.Equal(CInt(Program.TSAs.GetTsa(&H42).tile1), View(world, 1).NameTable(6, 8).Tile)
         Assert.Equal(2, View(world, 1).NameTable(6, 8).Palette)
         ' Palette mode keeps block (7,2) (sample byte 7 + 7*16 + 2) and sets its palette.
+        ' The attribute byte's other fields are kept.
         picker.SelectedPal = 3
+        rom(Attr(0, 1) + 2 + 7 * 12) = &H51
         CallMember(View(world, 1), "PaintLayout", 7 * 16, 2 * 16, False, False, True, False)
         Assert.Equal(7 + 7 * 16 + 2, CInt(rom(Layout(0, 1) + 2 + 7 * 11)))
-        Assert.Equal(3 << Shift(7, 2), CInt(rom(Attr(0, 1) + 2 + 7 * 12)))
+        Assert.Equal(&H51 Or 3 << Shift(7, 2), CInt(rom(Attr(0, 1) + 2 + 7 * 12)))
         OnlyChanged(before, rom.data, Layout(0, 1), 704, Attr(0, 1), 192)
 
         ' A right click grabs block (9,6) and its palette (1 + 9\4 + 6\3) And 3 = 1 into the picker.

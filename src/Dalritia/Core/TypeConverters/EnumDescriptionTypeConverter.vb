@@ -39,7 +39,7 @@ Namespace Dalritia.Core.TypeConverters
 				' Only Enum-to-String is handled here; other targets go to EnumConverter.
 				Return GetEnumDescription(DirectCast(value, [Enum]))
 			ElseIf TypeOf value Is String AndAlso destinationType Is GetType(String) Then
-				' A string value is taken as a member name of EnumType.
+				' A string value is taken as a member name of EnumType; other text comes back as it is.
 				Return GetEnumDescription(EnumType, CStr(value))
 			Else
 				Return MyBase.ConvertTo(context, culture, value, destinationType)
@@ -62,6 +62,7 @@ Namespace Dalritia.Core.TypeConverters
 		End Function
 		Public Shared Function GetEnumDescription(ByVal value As Type, ByVal name As String) As String
 			Dim fieldInfo As System.Reflection.FieldInfo = value.GetField(name)
+			If fieldInfo Is Nothing Then Return name
 			Dim attributes As DescriptionAttribute() = DirectCast(fieldInfo.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
 			If attributes.Length > 0 Then
 				Return attributes(0).Description
