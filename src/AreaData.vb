@@ -404,7 +404,7 @@ Partial Public Class AreaData
     ''' <summary>
     ''' Bit 6 of the second item byte.
     ''' </summary>
-    Public Function GetCave_PayMeToTalk(ByVal cave As Integer) As Boolean
+    Public Function GetCavePayMeToTalk(ByVal cave As Integer) As Boolean
         Return Rom(_pCaveItems + cave * 3 + 1) And &H40
     End Function
     Public Sub SetCavePayMeToTalk(ByVal cave As Integer, ByVal value As Boolean)

@@ -43,19 +43,19 @@ Public Class ArrangerManager
     ''' </summary>
     Public Function SaveArrangerFiles() As Integer
         Dim Filestream As IO.Stream
-        Dim bErros As Boolean = False
+        Dim anyFailed As Boolean = False
 
         For i As Integer = 0 To Arrangers.Count - 1
             Filestream = GetArrangerFileForWriting(i)
             If Filestream Is Nothing Then
-                bErros = True
+                anyFailed = True
             Else
                 Call Arrangers(i).ExportLayout(Filestream)
                 Filestream.Dispose()
             End If
         Next
 
-        If bErros Then Return -1
+        If anyFailed Then Return -1
         Return Arrangers.Count
 
     End Function

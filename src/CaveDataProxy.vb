@@ -223,7 +223,7 @@ Friend Class CaveDataProxy
     DisplayName("Pay to talk")>
    Public Property PayMeToTalk As YupNopeOptions
       Get
-         Return If(Area.GetCave_PayMeToTalk(CaveIndex), YupNopeOptions.Yup, YupNopeOptions.Nope)
+         Return If(Area.GetCavePayMeToTalk(CaveIndex), YupNopeOptions.Yup, YupNopeOptions.Nope)
       End Get
       Set(ByVal value As YupNopeOptions)
          Area.SetCavePayMeToTalk(CaveIndex, value = YupNopeOptions.Yup)

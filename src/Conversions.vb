@@ -74,15 +74,15 @@ Module Conversions
         If value(0) = "$"c Then
             If value.Length > 3 Then Throw New Exception("Invalid number.")
             value = value.Substring(1)
-            Dim tmp As Byte = 0
-            success = Byte.TryParse(value, Globalization.NumberStyles.HexNumber, Nothing, tmp)
+            Dim hexValue As Byte = 0
+            success = Byte.TryParse(value, Globalization.NumberStyles.HexNumber, Nothing, hexValue)
             If Not success Then Throw New Exception("Invalid number.")
-            Return tmp
+            Return hexValue
         End If
-        Dim tmp2 As Integer = 0
-        success = Integer.TryParse(value, tmp2)
-        If Not success OrElse tmp2 < 0 OrElse tmp2 > &HFF Then Throw New Exception("Invalid number.")
-        Return CByte(tmp2)
+        Dim decimalValue As Integer = 0
+        success = Integer.TryParse(value, decimalValue)
+        If Not success OrElse decimalValue < 0 OrElse decimalValue > &HFF Then Throw New Exception("Invalid number.")
+        Return CByte(decimalValue)
 
     End Function
 

@@ -162,7 +162,7 @@ Public Class ScreenDataProxy
             If Data.GetQuest1Secret Then Return YupNopeOptions.Yup Else Return YupNopeOptions.Nope
         End Get
         Set(ByVal value As YupNopeOptions)
-            Data.Setquest1Secret(value = YupNopeOptions.Yup)
+            Data.SetQuest1Secret(value = YupNopeOptions.Yup)
         End Set
     End Property
     <DisplayName("Quest 2")> _
@@ -173,7 +173,7 @@ Public Class ScreenDataProxy
             If Data.GetQuest2Secret Then Return YupNopeOptions.Yup Else Return YupNopeOptions.Nope
         End Get
         Set(ByVal value As YupNopeOptions)
-            Data.Setquest2Secret(value = YupNopeOptions.Yup)
+            Data.SetQuest2Secret(value = YupNopeOptions.Yup)
         End Set
     End Property
     <DisplayName("Chest Item")> _
@@ -258,7 +258,7 @@ Public Class ScreenDataProxy
     Public Property ArmosSecretType() As Byte
         Get
             ' This value is separate from SecretType and is read through its own ScreenData calls.
-            Return Data.GetArmoSecretType()
+            Return Data.GetArmosSecretType()
         End Get
         Set(ByVal value As Byte)
             Data.SetArmosSecretType(value)
@@ -362,7 +362,7 @@ Public Class ScreenDataProxy
             End If
         End Get
         Set(ByVal value As YupNopeOptions)
-            Me.Data.SetEnemiesFromSizes(value = YupNopeOptions.Yup)
+            Me.Data.SetEnemiesFromSides(value = YupNopeOptions.Yup)
         End Set
     End Property
     <Category("Monsters")> _

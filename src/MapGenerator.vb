@@ -191,34 +191,34 @@ Public Class MapGenerator
             If Map.Rom Is Nothing Then Return
 
             Dim index As Integer = Map.LocationToIndex(location)
-            Dim _ScreenData As ScreenData = Map.Area.Screens(index)
+            Dim screen As ScreenData = Map.Area.Screens(index)
             ' Any other layout type leaves the name table unchanged.
-            If _ScreenData.ScreenType = ScreenLayoutType.TsaArray Then
-                ConstructTsaScreen(_ScreenData)
-            ElseIf _ScreenData.ScreenType = ScreenLayoutType.TileArray Then
-                ConstructTileScreen(_ScreenData)
+            If screen.ScreenType = ScreenLayoutType.TsaArray Then
+                ConstructTsaScreen(screen)
+            ElseIf screen.ScreenType = ScreenLayoutType.TileArray Then
+                ConstructTileScreen(screen)
             End If
         End Sub
 
-        Public Sub ConstructTileScreen(ByVal _ScreenData As ScreenData)
+        Public Sub ConstructTileScreen(ByVal screen As ScreenData)
             'Screens are drawn in large 32x22 tiles
             For bigX As Integer = 0 To 31
                 For bigY As Integer = 0 To 21
                     ' One attribute covers 2x2 tiles, so tile column 5 uses attribute column 2.
                     ' And 3 keeps the palette number to 0..3.
-                    Dim attr As Byte = _ScreenData.GetTileAttribute(bigX >> 1, bigY >> 1) And 3
-                    NameTable(bigX, bigY) = New TileEntry(_ScreenData.GetTile(bigX, bigY), attr)
+                    Dim attr As Byte = screen.GetTileAttribute(bigX >> 1, bigY >> 1) And 3
+                    NameTable(bigX, bigY) = New TileEntry(screen.GetTile(bigX, bigY), attr)
                 Next
             Next
         End Sub
 
-        Public Sub ConstructTsaScreen(ByVal _ScreenData As ScreenData)
+        Public Sub ConstructTsaScreen(ByVal screen As ScreenData)
             'Convert TSA's and draw in 16x11 grid
             Dim smallX, smallY As Integer
             Dim bigX, bigY As Integer
             Dim tsaNum As Byte
             Dim attr As Byte
-            Dim _TSA As TSA
+            Dim block As TSA
 
             For bigX = 0 To 15
                 For bigY = 0 To 10
@@ -227,13 +227,13 @@ Public Class MapGenerator
                     ' right column.
                     smallX = bigX * 2
                     smallY = bigY * 2
-                    tsaNum = _ScreenData.GetTsa(bigX, bigY)
-                    attr = _ScreenData.GetTileAttribute(bigX, bigY) And 3
-                    _TSA = TSAs.GetTsa(tsaNum)
-                    NameTable(smallX, smallY) = New TileEntry(_TSA.tile1, attr)
-                    NameTable(smallX + 1, smallY) = New TileEntry(_TSA.tile3, attr)
-                    NameTable(smallX, smallY + 1) = New TileEntry(_TSA.tile2, attr)
-                    NameTable(smallX + 1, smallY + 1) = New TileEntry(_TSA.tile4, attr)
+                    tsaNum = screen.GetTsa(bigX, bigY)
+                    attr = screen.GetTileAttribute(bigX, bigY) And 3
+                    block = TSAs.GetTsa(tsaNum)
+                    NameTable(smallX, smallY) = New TileEntry(block.tile1, attr)
+                    NameTable(smallX + 1, smallY) = New TileEntry(block.tile3, attr)
+                    NameTable(smallX, smallY + 1) = New TileEntry(block.tile2, attr)
+                    NameTable(smallX + 1, smallY + 1) = New TileEntry(block.tile4, attr)
                 Next
             Next
 

@@ -63,8 +63,8 @@ Public Class Mmc5
     ''' banks 26 and 27, starting at &amp;H34000.
     ''' </summary>
     Public Function Get16KBank(ByVal allBanks As Integer) As Mmc5Bank
-        Dim temp As Integer = allBanks * 2
-        Return New Mmc5Bank(Me.Rom, temp, temp + 1, temp, temp + 1)
+        Dim firstBank As Integer = allBanks * 2
+        Return New Mmc5Bank(Me.Rom, firstBank, firstBank + 1, firstBank, firstBank + 1)
     End Function
 End Class
 
@@ -114,16 +114,16 @@ Public Class Mmc5Bank
     ''' Get16KBank that means 8000 or A000, never C000 or E000.
     ''' </summary>
     Protected Overrides Function getAddress(ByVal unheaderedOffset As Integer) As pCpu
-        Dim temp As Integer
-        temp = unheaderedOffset - _BaseOffset8000
-        ' temp is below &H2000, so Or-ing in the window base is the same as adding it.
-        If temp >= 0 AndAlso temp <= &H1FFF Then Return cpCpu(temp Or &H8000)
-        temp = unheaderedOffset - _BaseOffsetA000
-        If temp >= 0 AndAlso temp <= &H1FFF Then Return cpCpu(temp Or &HA000)
-        temp = unheaderedOffset - _BaseOffsetC000
-        If temp >= 0 AndAlso temp <= &H1FFF Then Return cpCpu(temp Or &HC000)
-        temp = unheaderedOffset - _BaseOffsetE000
-        If temp >= 0 AndAlso temp <= &H1FFF Then Return cpCpu(temp Or &HE000)
+        Dim windowOffset As Integer
+        windowOffset = unheaderedOffset - _BaseOffset8000
+        ' windowOffset is below &H2000, so Or-ing in the window base is the same as adding it.
+        If windowOffset >= 0 AndAlso windowOffset <= &H1FFF Then Return cpCpu(windowOffset Or &H8000)
+        windowOffset = unheaderedOffset - _BaseOffsetA000
+        If windowOffset >= 0 AndAlso windowOffset <= &H1FFF Then Return cpCpu(windowOffset Or &HA000)
+        windowOffset = unheaderedOffset - _BaseOffsetC000
+        If windowOffset >= 0 AndAlso windowOffset <= &H1FFF Then Return cpCpu(windowOffset Or &HC000)
+        windowOffset = unheaderedOffset - _BaseOffsetE000
+        If windowOffset >= 0 AndAlso windowOffset <= &H1FFF Then Return cpCpu(windowOffset Or &HE000)
         ' An offset outside all four banks has no CPU address.
         Return pCpu.NullPointer
     End Function

@@ -136,7 +136,7 @@ Public Class ScreenData
         Rom(_pSecretData) = value
     End Sub
 
-    Public Function GetArmoSecretType() As Byte
+    Public Function GetArmosSecretType() As Byte
         Return Rom(_pArmosSecret)
     End Function
     Public Sub SetArmosSecretType(ByVal value As Byte)
@@ -210,17 +210,17 @@ Public Class ScreenData
         att = Rom(_pAttributes + y + x * 12)
         Dim xy As Integer
         xy = (x Mod 2) + (y Mod 2) * 2
-        Dim nop As Integer
-        nop = xy * 2
-        Return CType(att >> (nop), Byte)
+        Dim shift As Integer
+        shift = xy * 2
+        Return CType(att >> (shift), Byte)
     End Function
 
     Public Sub SetTileAttribute(ByVal x As Integer, ByVal y As Integer, ByVal pal As Integer)
         Dim xy As Integer
         xy = (x Mod 2) + (y Mod 2) * 2
-        Dim nop As Integer
-        nop = xy * 2
-        Rom(_pAttributes + y + x * 12) = CType(Rom(_pAttributes + y + x * 12) And Not (3 << nop) Or (pal And 3) << (nop), Byte)
+        Dim shift As Integer
+        shift = xy * 2
+        Rom(_pAttributes + y + x * 12) = CType(Rom(_pAttributes + y + x * 12) And Not (3 << shift) Or (pal And 3) << (shift), Byte)
     End Sub
 
 
@@ -251,8 +251,8 @@ Public Class ScreenData
         Return (Rom(_pScreenProp0) And 4) <> 0
     End Function
 
-    Public Sub SetWaveSfx(ByVal zora As Boolean)
-        If zora Then
+    Public Sub SetWaveSfx(ByVal value As Boolean)
+        If value Then
             Rom(_pScreenProp0) = CType(Rom(_pScreenProp0) Or 4, Byte)
         Else
             Rom(_pScreenProp0) = CType(Rom(_pScreenProp0) And &HFB, Byte)
@@ -302,7 +302,7 @@ Public Class ScreenData
         Return (Rom(_pScreenProp5) And 8) <> 0
     End Function
 
-    Public Sub SetEnemiesFromSizes(ByVal value As Boolean)
+    Public Sub SetEnemiesFromSides(ByVal value As Boolean)
         If value Then
             Rom(_pScreenProp5) = CType(Rom(_pScreenProp5) Or 8, Byte)
         Else
@@ -315,7 +315,7 @@ Public Class ScreenData
         ' False.
         Return (Rom(_pScreenProp5) And &H80) = 0
     End Function
-    Public Sub Setquest1Secret(ByVal value As Boolean)
+    Public Sub SetQuest1Secret(ByVal value As Boolean)
         If Not value Then
             Rom(_pScreenProp5) = CType(Rom(_pScreenProp5) Or &H80, Byte)
         Else
@@ -327,7 +327,7 @@ Public Class ScreenData
         ' Same inverted sense as quest 1, using bit 6.
         Return (Rom(_pScreenProp5) And &H40) = 0
     End Function
-    Public Sub Setquest2Secret(ByVal value As Boolean)
+    Public Sub SetQuest2Secret(ByVal value As Boolean)
         If Not value Then
             Rom(_pScreenProp5) = CType(Rom(_pScreenProp5) Or &H40, Byte)
         Else

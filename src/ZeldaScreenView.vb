@@ -77,18 +77,17 @@ Public Class ZeldaScreenView
     End Sub
 
     Public Sub ConstructTileScreen()
-        Dim tile As Byte
         Dim pal As Byte
 
         For x As Integer = 0 To 31
             For y As Integer = 0 To 21
                 ' One attribute covers 2x2 tiles, so tile (5,7) reads attribute (2,3). Only the
                 ' low two bits are kept.
-                tile = _ScreenData.GetTileAttribute(x >> 1, y >> 1) And 3
+                pal = _ScreenData.GetTileAttribute(x >> 1, y >> 1) And 3
                 ' Entries in the last layout row (y=21) get 8 added to their second TileEntry
                 ' argument.
-                If y = 21 Then tile += 8
-                Me.NameTable(x, y) = New TileEntry(_ScreenData.GetTile(x, y), tile)
+                If y = 21 Then pal += 8
+                Me.NameTable(x, y) = New TileEntry(_ScreenData.GetTile(x, y), pal)
             Next
         Next
 
@@ -233,7 +232,7 @@ Public Class ZeldaScreenView
                 End If
             End If
 
-            If GetCavexitRect().Contains(screenX, screenY) Then
+            If GetCaveExitRect().Contains(screenX, screenY) Then
                 _IsDraggingExit = True
                 Exit Sub
             ElseIf GetSecretRect().Contains(screenX, screenY) Then
@@ -564,7 +563,7 @@ Public Class ZeldaScreenView
         If _IsDraggingExit Then
             Dim oldX As Integer = Me.ScreenData.GetCaveExitX
             Dim oldY As Integer = Me.ScreenData.GetCaveExitY + 1
-            ' The stored exit Y is one block above where its marker is drawn (see GetCavexitRect).
+            ' The stored exit Y is one block above where its marker is drawn (see GetCaveExitRect).
             ' With the pointer on block row 5, the stored value is 4 and the marker sits on row 5.
             ' The clamp to 0..7 keeps the marker on rows 1 to 8.
             Dim secY As Integer = screenY2 - 1
@@ -693,7 +692,7 @@ Public Class ZeldaScreenView
         Return New Rectangle(ScreenData.GraveX, Math.Max(ScreenData.GraveY - 64, 0), 16, 16)
     End Function
 
-    Public Function GetCavexitRect() As Rectangle
+    Public Function GetCaveExitRect() As Rectangle
         Return New Rectangle(ScreenData.GetCaveExitX * 16, ScreenData.GetCaveExitY * 16 + 16, 16, 16)
     End Function
 

@@ -86,13 +86,13 @@ Public Class ZeldaWorldView
         End Set
     End Property
 
-    Private _ShowArmoSecrets As Boolean = True
+    Private _ShowArmosSecrets As Boolean = True
     Public Property ShowArmosSecrets() As Boolean
         Get
-            Return Me._ShowArmoSecrets
+            Return Me._ShowArmosSecrets
         End Get
         Set(ByVal value As Boolean)
-            Me._ShowArmoSecrets = value
+            Me._ShowArmosSecrets = value
             Me.RedrawAll()
         End Set
     End Property
@@ -108,13 +108,13 @@ Public Class ZeldaWorldView
         End Set
     End Property
 
-    Private _AlignBlockToGrid As Boolean
+    Private _AlignBlocksToGrid As Boolean
     Public Property AlignBlocksToGrid() As Boolean
         Get
-            Return Me._AlignBlockToGrid
+            Return Me._AlignBlocksToGrid
         End Get
         Set(ByVal value As Boolean)
-            Me._AlignBlockToGrid = value
+            Me._AlignBlocksToGrid = value
         End Set
     End Property
 
