@@ -118,12 +118,11 @@ Partial Public Class AreaData
 
         ' Load screens
         For secidx As Integer = 0 To _SectionFormats.Count - 1
-            ' Triplicate, lre
-            _SectionPatternTables.Add(CType(Nothing, PatternTable))
+            _SectionPatternTables.Add(Nothing)
             ' Pattern table slots stay empty until LoadPatternsForSection fills them on first
             ' request, but palettes are loaded at once.
-            _SectionPatternDisplay.Add(CType(Nothing, PatternTable))
-            _SectionPalettes.Add(New CompositePalette(CType(Rom, Nes.Rom), _SectionFormats(secidx).GetInteger("oPalette")))
+            _SectionPatternDisplay.Add(Nothing)
+            _SectionPalettes.Add(New CompositePalette(Rom, _SectionFormats(secidx).GetInteger("oPalette")))
 
             ' Parse the relevant information about the secton and its screens
             Dim section As RomSpecNode = _SectionFormats(secidx)

@@ -19,8 +19,6 @@ Public Class ChrUsage
 
     Public Sub New(ByVal rom As ZeldaRom)
         _Rom = rom
-        With rom.data
-        End With
     End Sub
 
     ''' <summary>

@@ -3,8 +3,7 @@ Imports Romulus.Nes
 Module Conversions
 
     Public Function cpCpu(ByVal address As Integer) As pCpu
-        Dim obj As New pCpu(address)
-        Return obj
+        Return New pCpu(address)
     End Function
     ''' <summary>
     ''' Whitespace is skipped anywhere, even between the two digits of a byte. "1A 2b" gives

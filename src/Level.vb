@@ -1,13 +1,6 @@
 Imports System.ComponentModel
-Imports System.Xml.Serialization
-Imports Romulus
-Imports Infedit.Editors
-Imports System.Xml.XPath
-Imports Infedit.Dalritia
 Imports Infedit.Dalritia.Core.TypeConverters
-Imports Infedit.Dalritia.Core
 Imports Infedit.Welvovex.Util
-Imports Infedit.Welvovex
 
 ''' <summary>
 ''' Wraps one ScreenData for a PropertyGrid. ScreenData holds positions as pixel bytes, and the grid
@@ -200,7 +193,7 @@ Public Class ScreenDataProxy
             Return Data.ArmosX \ 16
         End Get
         Set(ByVal value As Integer)
-            Data.ArmosX = CByte(((value * 16)) And 255)
+            Data.ArmosX = CByte((value * 16) And 255)
             OnVisualChange()
         End Set
     End Property
@@ -311,8 +304,7 @@ Public Class ScreenDataProxy
      <TypeConverter(GetType(EnumDescConverter))> _
     Public Property Zora() As YupNopeOptions
         Get
-            Dim z As Boolean = Data.GetZora()
-            If z Then
+            If Data.GetZora() Then
                 Return YupNopeOptions.Yup
             End If
             Return YupNopeOptions.Nope
@@ -327,8 +319,7 @@ Public Class ScreenDataProxy
      <TypeConverter(GetType(EnumDescConverter))> _
     Public Property WaveSfx() As YupNopeOptions
         Get
-            Dim v As Boolean = Data.GetWaveSfx
-            If v Then
+            If Data.GetWaveSfx Then
                 Return YupNopeOptions.Yup
             End If
             Return YupNopeOptions.Nope

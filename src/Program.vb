@@ -94,7 +94,7 @@ Public Module Program
 
                     Dim values() As Byte = ParseHex(right)
                     ' The right side must parse to exactly four bytes.
-                    If values Is Nothing = True OrElse values.Length <> 4 Then
+                    If values Is Nothing OrElse values.Length <> 4 Then
                         ParseErrors.Add(lineNum + 1) 'invalid right hand side
                         Continue For
                     End If

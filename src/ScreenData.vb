@@ -584,8 +584,7 @@ Public Structure SecretRevealData
                 ' The address is an offset into a buffer at &H6530 with 22 rows per column. &H6562
                 ' is offset 50, which gives Y 6 and X 2. Addresses at or below the buffer start,
                 ' including 0, read as (0, 0).
-                Dim sa As Integer = a - ScreenBufferAddress '&H6530
-                If a = 0 Then sa = 0
+                Dim sa As Integer = a - ScreenBufferAddress
                 If sa <= 0 Then sa = 0
                 t.Y = CType(sa Mod 22, Byte)
                 t.X = CType((sa \ 22) And &HFF, Byte)
@@ -606,7 +605,7 @@ Public Structure SecretRevealData
     ''' </summary>
     Public Sub WriteToRom(ByVal data() As Byte, ByVal offset As Integer)
         ' tIndex is the index of the next tile to load, because t already holds Tile1.
-        Dim tIndex As Integer = 0 + 1
+        Dim tIndex As Integer = 1
         Dim t As SecretRevealTile = Me.Tile1
         Dim roffset As Integer = 0
         Valid = True
@@ -641,7 +640,7 @@ Public Structure SecretRevealData
     ''' Saves this secret reveal data's tile list into its place in the rom at an address given as an offset from the start of the rom.
     ''' </summary>
     Public Sub WriteToRom_TilesOnly(ByVal data() As Byte, ByVal offset As Integer)
-        Dim tIndex As Integer = 0 + 1
+        Dim tIndex As Integer = 1
         Dim t As SecretRevealTile = Me.Tile1
         Dim roffset As Integer = 0
         Valid = True
@@ -652,8 +651,7 @@ Public Structure SecretRevealData
                 roffset += 1
             ElseIf MacroFormat(i) = MacroTileAddress Then
                 ' Address bytes are skipped, leaving the stored positions unchanged.
-                roffset += 1
-                roffset += 1
+                roffset += 2
                 If tIndex < 4 Then t = Me(tIndex)
                 tIndex += 1
             Else

@@ -52,9 +52,8 @@ Public Class ZeldaScreenView
 
     Public ReadOnly Property ScreenID As Integer
         Get
-            Dim index As CellIndex = Me.GridLocation
             ' Sixteen screens per row. Grid (3,2) is screen 3 + 32 = 35.
-            Return index.X + (Me.GridLocation.Y * 16)
+            Return Me.GridLocation.X + (Me.GridLocation.Y * 16)
         End Get
     End Property
 
@@ -204,10 +203,6 @@ Public Class ZeldaScreenView
 
         If Me.ScreenData Is Nothing Then Return
 
-        Dim tileX As Integer = screenX \ 8
-        Dim tileY As Integer = screenY \ 8
-        Dim secX As Integer = screenX \ 16
-        Dim secY As Integer = screenY \ 16
         Dim Right As Boolean
         Dim Shift As Boolean
         Dim Alt As Boolean
@@ -299,7 +294,7 @@ Public Class ZeldaScreenView
                 x = 2 + (n \ 2)
                 If handledSecretRev = False AndAlso tileX = x AndAlso tileY = y Then
                     tempR = armosreveal(n)
-                    tempR.Tile = CByte(tile)
+                    tempR.Tile = tile
                     armosreveal(n) = tempR
                     Me.ScreenData.SetArmosReveal(armosreveal)
                     handledSecretRev = True
@@ -314,7 +309,7 @@ Public Class ZeldaScreenView
                 If handledSecretRev = False AndAlso tileX = reveal(n).X AndAlso _
                 tileY = reveal(n).Y Then
                     Dim tempRev As SecretRevealTile = reveal(n)
-                    tempRev.Tile = CByte(tile)
+                    tempRev.Tile = tile
                     reveal(n) = tempRev
                     Me.ScreenData.SetSecretReveal(reveal)
                     handledSecretRev = True
@@ -323,12 +318,12 @@ Public Class ZeldaScreenView
         End If
 
         If handledSecretRev = False Then
-            Me.ScreenData.SetTile(tileX, tileY, CByte(tile))
+            Me.ScreenData.SetTile(tileX, tileY, tile)
         End If
 
         ' The attribute is written even when a reveal entry took the tile. Each attribute covers a
         ' 2x2 tile cell.
-        Me.ScreenData.SetTileAttribute(tileX \ 2, tileY \ 2, CByte(pal))
+        Me.ScreenData.SetTileAttribute(tileX \ 2, tileY \ 2, pal)
 
         Me.RenderScreen()
         ' Takes block (16px) coordinates, so the tile is halved. Tile (7,5) repaints block (3,2).
@@ -339,8 +334,8 @@ Public Class ZeldaScreenView
     Public Sub DrawTsa(tsaX As Integer, tsaY As Integer, tsa As Byte, pal As Byte)
         If tsaX < 0 OrElse tsaY < 0 OrElse tsaX > 15 OrElse tsaY > 10 Then Return
 
-        Me.ScreenData.SetTsa(tsaX, tsaY, CByte(tsa))
-        Me.ScreenData.SetTileAttribute(tsaX, tsaY, CByte(pal))
+        Me.ScreenData.SetTsa(tsaX, tsaY, tsa)
+        Me.ScreenData.SetTileAttribute(tsaX, tsaY, pal)
 
         Me.RenderScreen()
         InvalidateTile(tsaX, tsaY)
@@ -353,20 +348,20 @@ Public Class ZeldaScreenView
         If Me.ScreenData.ScreenType = ScreenLayoutType.TileArray Then
             For x As Integer = 0 To 31
                 For y As Integer = 0 To 21
-                    Me.ScreenData.SetTile(x, y, CByte(tile))
+                    Me.ScreenData.SetTile(x, y, tile)
                 Next
             Next
 
             For x As Integer = 0 To 15
                 For y As Integer = 0 To 10
-                    Me.ScreenData.SetTileAttribute(x, y, CByte(pal))
+                    Me.ScreenData.SetTileAttribute(x, y, pal)
                 Next
             Next
         ElseIf Me.ScreenData.ScreenType = ScreenLayoutType.TsaArray Then
             For x As Integer = 0 To 15
                 For y As Integer = 0 To 10
-                    Me.ScreenData.SetTsa(x, y, CByte(tile))
-                    Me.ScreenData.SetTileAttribute(x, y, CByte(pal))
+                    Me.ScreenData.SetTsa(x, y, tile)
+                    Me.ScreenData.SetTileAttribute(x, y, pal)
                 Next
             Next
         End If
@@ -391,7 +386,7 @@ Public Class ZeldaScreenView
 
             For x As Integer = 0 To 15
                 For y As Integer = 0 To 10
-                    Me.ScreenData.SetTileAttribute(x, y, CByte(pal))
+                    Me.ScreenData.SetTileAttribute(x, y, pal)
                 Next
             Next
         End If
@@ -443,10 +438,10 @@ Public Class ZeldaScreenView
                 If Host.AlignBlocksToGrid Then tileX = tileX And Not 1 : tileY = tileY And Not 1
                 If grabMode Then
                     Dim selectedBlock As TSA
-                    selectedBlock.tile1 = CByte(Me.ScreenData.GetTile(tileX, tileY))
-                    selectedBlock.tile2 = CByte(Me.ScreenData.GetTile(tileX, tileY + 1))
-                    selectedBlock.tile3 = CByte(Me.ScreenData.GetTile(tileX + 1, tileY))
-                    selectedBlock.tile4 = CByte(Me.ScreenData.GetTile(tileX + 1, tileY + 1))
+                    selectedBlock.tile1 = Me.ScreenData.GetTile(tileX, tileY)
+                    selectedBlock.tile2 = Me.ScreenData.GetTile(tileX, tileY + 1)
+                    selectedBlock.tile3 = Me.ScreenData.GetTile(tileX + 1, tileY)
+                    selectedBlock.tile4 = Me.ScreenData.GetTile(tileX + 1, tileY + 1)
                     Host.TsaClipboard = selectedBlock
                     ' The palette comes from the attribute cell that contains the clicked pixel.
                     Host.SelectedPalette = Me.ScreenData.GetTileAttribute(secX, secY)
@@ -492,8 +487,6 @@ Public Class ZeldaScreenView
 
         Dim screenX2 As Integer = screenX \ 16
         Dim screenY2 As Integer = screenY \ 16
-        Dim tileX As Integer = screenX \ 8
-        Dim tileY As Integer = screenY \ 8
 
         ' Repeats the mode captured at mouse-down, with grab and ready-block always off.
         If _IsDrawing Then
