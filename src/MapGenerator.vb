@@ -43,12 +43,12 @@ Public Class MapGenerator
     Public Sub DrawMapSection(ByVal region As Rectangle, ByVal scale As MapScale)
         'Convert region to screen coordinates
         'Rectangle is end-exclusive, so subtract one pixel
-        Dim xMin As Integer = region.X \ 256
+        Dim xMin As Integer = region.X \ ScreenWidth
         ' Right and Bottom are end-exclusive. A region with X=0 and width 256 gives (256-1)\256 =
         ' 0, so only screen column 0 is queued and not column 1.
-        Dim xMax As Integer = (region.Right - 1) \ 256
-        Dim yMin As Integer = region.Y \ 176
-        Dim yMax As Integer = (region.Bottom - 1) \ 176
+        Dim xMax As Integer = (region.Right - 1) \ ScreenWidth
+        Dim yMin As Integer = region.Y \ ScreenHeight
+        Dim yMax As Integer = (region.Bottom - 1) \ ScreenHeight
         'clip to map size
         If xMin < 0 Then xMin = 0
         ' The map is 16x16 screens (see LocationToIndex), so both ends of the range are clamped to
@@ -320,7 +320,7 @@ Public Class MapGenerator
             ' Returning Me keeps this item in the active slot, so the 256 screens are drawn one
             ' per loop pass.
             _screenIndex += 1
-            If _screenIndex >= 256 Then
+            If _screenIndex >= MapSize Then
                 Return Nothing
             End If
             Return Me

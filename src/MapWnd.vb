@@ -63,11 +63,11 @@ Public Class frmMap
             'screen is invalidated and repainted as its rendered
 
             'first grab the rendered screen location, and convert it to a zoom-independant rectangle
-            Dim screenpos As New Rectangle(MapGen.RenderedScreen.X * 256, MapGen.RenderedScreen.Y * 176, 256, 176)
+            Dim screenpos As New Rectangle(MapGen.RenderedScreen.X * MapGenerator.ScreenWidth, MapGen.RenderedScreen.Y * MapGenerator.ScreenHeight, MapGenerator.ScreenWidth, MapGenerator.ScreenHeight)
             ' Full-size screen position is converted to control coordinates. For example, screen
             ' (3,2) at divisor 4 becomes (192,88) with size 64x44.
-            Dim drawpos As New Rectangle(screenpos.X \ sizer, screenpos.Y \ sizer, 256 \ sizer, 176 \ sizer)
-            Dim source As New Rectangle(0, 0, 256, 176)
+            Dim drawpos As New Rectangle(screenpos.X \ sizer, screenpos.Y \ sizer, MapGenerator.ScreenWidth \ sizer, MapGenerator.ScreenHeight \ sizer)
+            Dim source As New Rectangle(0, 0, MapGenerator.ScreenWidth, MapGenerator.ScreenHeight)
 
             'save state
             Dim drawmode As InterpolationMode = e.Graphics.InterpolationMode
@@ -100,8 +100,8 @@ Public Class frmMap
         _screenReady = True
         Dim sizer As Integer = CurrentScale
 
-        Dim screenpos As New Rectangle(MapGen.RenderedScreen.X * 256, MapGen.RenderedScreen.Y * 176, 256, 176)
-        Dim drawpos As New Rectangle(screenpos.X \ sizer, screenpos.Y \ sizer, 256 \ sizer, 176 \ sizer)
+        Dim screenpos As New Rectangle(MapGen.RenderedScreen.X * MapGenerator.ScreenWidth, MapGen.RenderedScreen.Y * MapGenerator.ScreenHeight, MapGenerator.ScreenWidth, MapGenerator.ScreenHeight)
+        Dim drawpos As New Rectangle(screenpos.X \ sizer, screenpos.Y \ sizer, MapGenerator.ScreenWidth \ sizer, MapGenerator.ScreenHeight \ sizer)
 
         MapView.Invalidate(drawpos)
         ' Update paints the invalidated area synchronously while _screenReady is still True.

@@ -82,10 +82,10 @@ Public Class Mmc5Bank
 
     Public Sub New(ByVal Rom As Rom, ByVal Bank8000 As Integer, ByVal BankA000 As Integer, ByVal BankC000 As Integer, ByVal BankE000 As Integer)
         MyBase.New(Rom)
-        _BaseOffset8000 = Bank8000 * &H2000
-        _BaseOffsetA000 = BankA000 * &H2000
-        _BaseOffsetC000 = BankC000 * &H2000
-        _BaseOffsetE000 = BankE000 * &H2000
+        _BaseOffset8000 = Bank8000 * Mmc5.BankSize
+        _BaseOffsetA000 = BankA000 * Mmc5.BankSize
+        _BaseOffsetC000 = BankC000 * Mmc5.BankSize
+        _BaseOffsetE000 = BankE000 * Mmc5.BankSize
     End Sub
 
     Public ReadOnly Property BaseOffset8000() As Integer

@@ -157,7 +157,7 @@ Public Class ZeldaRom
     ''' can-get-item flag and bit 7 the mystery flag. Caves 0 through 20 inclusive are accepted.
     ''' </summary>
     Public Function GetCaveStringIndex(ByVal Cave As Integer) As Byte
-        If Cave < 0 OrElse Cave > 20 Then
+        If Cave < 0 OrElse Cave > CaveCount Then
             Throw New ArgumentException("Invalid cave number specified.")
         End If
 
@@ -171,7 +171,7 @@ Public Class ZeldaRom
     End Sub
 
     Public Function GetCaveCanGetItem(ByVal Cave As Integer) As Boolean
-        If Cave < 0 OrElse Cave > 20 Then
+        If Cave < 0 OrElse Cave > CaveCount Then
             Throw New ArgumentException("Invalid cave number specified.")
         End If
 
@@ -188,7 +188,7 @@ Public Class ZeldaRom
     End Sub
 
     Public Function GetCaveMysteryFlag(ByVal Cave As Integer) As Boolean
-        If Cave < 0 OrElse Cave > 20 Then
+        If Cave < 0 OrElse Cave > CaveCount Then
             Throw New ArgumentException("Invalid cave number specified.")
         End If
 
