@@ -2,7 +2,7 @@ Imports System.IO
 Imports Infedit.Dalritia.Core.TypeConverters
 Imports Infedit.Welvovex.Util
 
-''' <summary>The rules the editing jobs rest on: the format text, its expressions and conversions.</summary>
+''' <summary>The rules the editor rests on: the format text, its expressions and conversions.</summary>
 Public Class RuleTests
     <Fact>
     Public Sub RomSpecGroupsByIndentAndReadsIntegers()

@@ -2,7 +2,7 @@ Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 Imports Romulus.Nes
 
-''' <summary>The world view, its screen views and the pickers that feed them (issue 6 jobs 3-16).</summary>
+''' <summary>The world view, its screen views and the pickers that feed them.</summary>
 Public Class ViewTests
     Private Shared Function Layout(ByVal area As Integer, ByVal screen As Integer) As Integer
         Return &H40010 + area * &H16000 + screen * 704
