@@ -141,13 +141,13 @@ Public Class Form1
 
             _TileEditMode = value
 
-            Dim pictures As Boolean = Not _TileEditMode
+            Dim showBlocks As Boolean = Not _TileEditMode
 
             TilePanel.Visible = _TileEditMode
-            tsaPicker.Visible = pictures
-            radTsaAll.Visible = pictures
-            radTsaHalf.Visible = pictures
-            radTsaNormal.Visible = pictures
+            tsaPicker.Visible = showBlocks
+            radTsaAll.Visible = showBlocks
+            radTsaHalf.Visible = showBlocks
+            radTsaNormal.Visible = showBlocks
 
             PaletteControl1.Visible = _TileEditMode
 

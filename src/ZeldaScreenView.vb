@@ -425,15 +425,15 @@ Public Class ZeldaScreenView
                 ' Clearing bits 0 and 4 gives the top-left tile of a 2x2 group, where the tile
                 ' below is &H10 further on. Selected tile &H35 paints &H24, &H25, &H34 and &H35.
                 Dim baseTile As Byte = Host.SelectedTile And &HEE
-                Dim Pal1 As Byte = CByte(Host.SelectedPalette)
+                Dim pal As Byte = CByte(Host.SelectedPalette)
                 ' Rounds down to even, so tile 7 becomes 6.
                 If Host.AlignBlocksToGrid Then tileX = tileX And Not 1 : tileY = tileY And Not 1
-                DrawTile(tileX, tileY, baseTile, Pal1)
+                DrawTile(tileX, tileY, baseTile, pal)
                 ' At the right or bottom edge, the parts of the block that fall outside the layout
                 ' are dropped.
-                If tileY < 21 Then DrawTile(tileX, tileY + 1, CByte(baseTile + &H10), Pal1)
-                If tileX < 31 Then DrawTile(tileX + 1, tileY, CByte(baseTile + 1), Pal1)
-                If tileY < 21 And tileX < 31 Then DrawTile(tileX + 1, tileY + 1, CByte(baseTile + &H11), Pal1)
+                If tileY < 21 Then DrawTile(tileX, tileY + 1, CByte(baseTile + &H10), pal)
+                If tileX < 31 Then DrawTile(tileX + 1, tileY, CByte(baseTile + 1), pal)
+                If tileY < 21 And tileX < 31 Then DrawTile(tileX + 1, tileY + 1, CByte(baseTile + &H11), pal)
             ElseIf blockMode Then
                 If Host.AlignBlocksToGrid Then tileX = tileX And Not 1 : tileY = tileY And Not 1
                 If grabMode Then
@@ -485,8 +485,8 @@ Public Class ZeldaScreenView
 
         If Me.ScreenData Is Nothing Then Return
 
-        Dim screenX2 As Integer = screenX \ 16
-        Dim screenY2 As Integer = screenY \ 16
+        Dim blockX As Integer = screenX \ 16
+        Dim blockY As Integer = screenY \ 16
 
         ' Repeats the mode captured at mouse-down, with grab and ready-block always off.
         If _IsDrawing Then
@@ -507,11 +507,11 @@ Public Class ZeldaScreenView
                 oldY = GetArmosRevealRect.Y \ 16
             End If
 
-            secY = screenY2
+            secY = blockY
             If secY < 0 Then secY = 0
             If secY > 10 Then secY = 10
 
-            secX = screenX2
+            secX = blockX
             If secX < 0 Then secX = 0
             If secX > 15 Then secX = 15
 
@@ -525,25 +525,25 @@ Public Class ZeldaScreenView
 
             ' Tile1 must be the top-left tile, because GetRevealRect places the marker from Tile1
             ' alone. For block (5,3) the tiles are (10,6), (10,7), (11,6) and (11,7).
-            Dim r1 As SecretRevealTile = reveal.Tile1
-            r1.X = CByte(secX * 2)
-            r1.Y = CByte(secY * 2)
-            reveal.Tile1 = r1
+            Dim tile As SecretRevealTile = reveal.Tile1
+            tile.X = CByte(secX * 2)
+            tile.Y = CByte(secY * 2)
+            reveal.Tile1 = tile
 
-            r1 = reveal.Tile2
-            r1.X = CByte(secX * 2)
-            r1.Y = CByte((secY * 2) + 1)
-            reveal.Tile2 = r1
+            tile = reveal.Tile2
+            tile.X = CByte(secX * 2)
+            tile.Y = CByte((secY * 2) + 1)
+            reveal.Tile2 = tile
 
-            r1 = reveal.Tile3
-            r1.X = CByte((secX * 2) + 1)
-            r1.Y = CByte(secY * 2)
-            reveal.Tile3 = r1
+            tile = reveal.Tile3
+            tile.X = CByte((secX * 2) + 1)
+            tile.Y = CByte(secY * 2)
+            reveal.Tile3 = tile
 
-            r1 = reveal.Tile4
-            r1.X = CByte((secX * 2) + 1)
-            r1.Y = CByte((secY * 2) + 1)
-            reveal.Tile4 = r1
+            tile = reveal.Tile4
+            tile.X = CByte((secX * 2) + 1)
+            tile.Y = CByte((secY * 2) + 1)
+            reveal.Tile4 = tile
 
             If _IsDraggingArmosReveal Then
             Else
@@ -559,21 +559,21 @@ Public Class ZeldaScreenView
             ' The stored exit Y is one block above where its marker is drawn (see GetCaveExitRect).
             ' With the pointer on block row 5, the stored value is 4 and the marker sits on row 5.
             ' The clamp to 0..7 keeps the marker on rows 1 to 8.
-            Dim secY As Integer = screenY2 - 1
+            Dim secY As Integer = blockY - 1
             If secY < 0 Then secY = 0
             If secY > 7 Then secY = 7
 
-            Dim secX As Integer = screenX2
+            Dim secX As Integer = blockX
             If secX < 0 Then secX = 0
             If secX > 15 Then secX = 15
 
-            Dim secY2 As Integer = secY + 1
+            Dim markerY As Integer = secY + 1
 
             Me.ScreenData.SetCaveExitX(secX)
             Me.ScreenData.SetCaveExitY(secY)
 
             InvalidateTile(oldX, oldY)
-            InvalidateTile(secX, secY2)
+            InvalidateTile(secX, markerY)
         End If
 
         If _IsDraggingSecret Or _IsDraggingArmos Then
@@ -591,11 +591,11 @@ Public Class ZeldaScreenView
                 oldY = GetArmosRect().Y \ 16
             End If
 
-            secY = screenY2
+            secY = blockY
             If secY < 0 Then secY = 0
             If secY > 10 Then secY = 10
 
-            secX = screenX2
+            secX = blockX
             If secX < 0 Then secX = 0
             If secX > 15 Then secX = 15
 
@@ -617,11 +617,11 @@ Public Class ZeldaScreenView
         If _IsDraggingBoulder Then
             Dim oldX As Integer = GetBoulderRect.X \ 16
             Dim oldY As Integer = GetBoulderRect.Y \ 16
-            Dim secY As Integer = screenY2
+            Dim secY As Integer = blockY
             If secY < 0 Then secY = 0
             If secY > 10 Then secY = 10
 
-            Dim secX As Integer = screenX2
+            Dim secX As Integer = blockX
             If secX < 0 Then secX = 0
             If secX > 15 Then secX = 15
 
@@ -635,11 +635,11 @@ Public Class ZeldaScreenView
         If _IsDraggingGrave Then
             Dim oldX As Integer = GetGraveRect.X \ 16
             Dim oldY As Integer = GetGraveRect.Y \ 16
-            Dim secY As Integer = screenY2
+            Dim secY As Integer = blockY
             If secY < 0 Then secY = 0
             If secY > 10 Then secY = 10
 
-            Dim secX As Integer = screenX2
+            Dim secX As Integer = blockX
             If secX < 0 Then secX = 0
             If secX > 15 Then secX = 15
 
