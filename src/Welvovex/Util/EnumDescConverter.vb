@@ -63,17 +63,17 @@ Public Class EnumDescConverter
     ''' ToString is returned.
     ''' </summary>
     Public Shared Function GetEnumDescription(ByVal value As [Enum]) As String
-        Dim fi As Object = value.GetType().GetField(value.ToString())
+        Dim fi As FieldInfo = value.GetType().GetField(value.ToString())
         If fi Is Nothing Then Return value.ToString()
-        Dim attributes As Object = DirectCast(fi.GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute())
+        Dim attributes As DescriptionAttribute() = DirectCast(fi.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
         Return If(attributes.Length > 0, attributes(0).Description, value.ToString())
     End Function
 
     Public Shared Function GetEnumDescription(ByVal value As Type, ByVal name As String) As String
-        Dim fi As Object = value.GetField(name)
+        Dim fi As FieldInfo = value.GetField(name)
         ' An unknown name returns the enum type's name, not the name passed in.
         If fi Is Nothing Then Return value.ToString
-        Dim attributes As Object = DirectCast(fi.GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute())
+        Dim attributes As DescriptionAttribute() = DirectCast(fi.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
         Return If(attributes.Length > 0, attributes(0).Description, name)
     End Function
 
@@ -84,13 +84,13 @@ Public Class EnumDescConverter
         ' description matches wins over a later field with that name. For static enum fields, the
         ' argument to GetValue is ignored.
         For Each fi As FieldInfo In value.GetFields()
-            Dim attributes As Object = DirectCast(fi.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
+            Dim attributes As DescriptionAttribute() = DirectCast(fi.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
             If attributes.Length > 0 Then
                 If attributes(0).Description = description Then Return fi.GetValue(fi.Name)
             End If
             If fi.Name = description Then Return fi.GetValue(fi.Name)
         Next
-        Return CObj(description)
+        Return description
     End Function
 
 End Class
