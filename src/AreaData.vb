@@ -85,11 +85,6 @@ Partial Public Class AreaData
             Throw New RomSpecException("RomSpec specifies an invalid area index (indecies must be unique and in sequential order).")
         End If
 
-        _LayoutBank1 = Rom.Mappers.Get16KBank(FirstAreaLayoutBank + Index * 2)
-        _LayoutBank2 = Rom.Mappers.Get16KBank(FirstAreaLayoutBank + Index * 2 + 1)
-        _AttributeBank1 = Rom.Mappers.Get16KBank(FirstAreaAttributeBank + Index * 2)
-        _AttributeBank2 = Rom.Mappers.Get16KBank(FirstAreaAttributeBank + Index * 2 + 1)
-
         _ScreenDataBank = Rom.Mappers.Get16KBank(FirstScreenDataBank + Index)
 
         _areaType = AreaType.Overworld
@@ -103,12 +98,16 @@ Partial Public Class AreaData
             End If
         End If
         ' A cave area takes the cave layout and attribute bank pairs instead.
+        Dim layoutBank As Integer = FirstAreaLayoutBank + Index * 2
+        Dim attributeBank As Integer = FirstAreaAttributeBank + Index * 2
         If _areaType = AreaType.Cave Then
-            _LayoutBank1 = Rom.Mappers.Get16KBank(FirstCaveLayoutBank)
-            _LayoutBank2 = Rom.Mappers.Get16KBank(FirstCaveLayoutBank + 1)
-            _AttributeBank1 = Rom.Mappers.Get16KBank(FirstCaveAttributeBank)
-            _AttributeBank2 = Rom.Mappers.Get16KBank(FirstCaveAttributeBank + 1)
+            layoutBank = FirstCaveLayoutBank
+            attributeBank = FirstCaveAttributeBank
         End If
+        _LayoutBank1 = Rom.Mappers.Get16KBank(layoutBank)
+        _LayoutBank2 = Rom.Mappers.Get16KBank(layoutBank + 1)
+        _AttributeBank1 = Rom.Mappers.Get16KBank(attributeBank)
+        _AttributeBank2 = Rom.Mappers.Get16KBank(attributeBank + 1)
 
         ' Load screen data
         Dim screens As New List(Of ScreenData)
